@@ -973,7 +973,9 @@ Public Class Calculator
     ''' Samples array was sized by Calculate, with a trailing Nothing slot.
     ''' </summary>
     Public Function ExecuteCalculate(ByVal SrcRunResults As Calculator.RunResultsData, ByVal ProcessedRunResults As Calculator.RunResultsData, ByVal FilteredRunResults As Calculator.RunResultsData) As Calculator.EndResultsData
+#If DEBUG Then
         Debugger.Launch()
+#End If
 
         Dim ret As Calculator.EndResultsData
 
