@@ -17,8 +17,8 @@ Public Class Calculator
     Public Function Calculate(ByVal context As CalculationContext) As ResultContext Implements ICalculator.ICalculator.Calculate
         'Raw data
         Dim SrcRunResults = New RunResultsData
-        ' val is reused by all three sample loops below.
-        Dim val As MeasureContext
+        ' sample is reused by all three sample loops below.
+        Dim sample As MeasureContext
         ' Each level is checked with ContainsKey before it is indexed, so a reagent, point,
         ' channel or value absent from the input is skipped. The matching field then keeps its
         ' default: Ct stays 0 and FluorescenceValues stays Nothing. The same pattern repeats for
@@ -270,28 +270,28 @@ Public Class Calculator
         ReDim SrcRunResults.Samples(context.SourceMeasuredValues.Samples.Count)
         Dim I As Integer = 0
 
-        For Each val In context.SourceMeasuredValues.Samples
+        For Each sample In context.SourceMeasuredValues.Samples
             ' Every slot gets its own MeasureData, even for a sample without Mix1, so
             ' ExecuteCalculate can read Mix1.Green.Ct at any filled index without a null check.
             ' Such a sample keeps both Ct values at 0 and so gets no result.
             SrcRunResults.Samples(I) = New MeasureData
-            If val.Points.ContainsKey("Mix1") Then
-                If val.Points("Mix1").Channels.ContainsKey("Green") Then
-                    If val.Points("Mix1").Channels("Green").Values.ContainsKey("Ct") Then
-                        SrcRunResults.Samples(I).Mix1.Green.Ct = CType(val.Points("Mix1").Channels("Green").Values("Ct"), Double)
+            If sample.Points.ContainsKey("Mix1") Then
+                If sample.Points("Mix1").Channels.ContainsKey("Green") Then
+                    If sample.Points("Mix1").Channels("Green").Values.ContainsKey("Ct") Then
+                        SrcRunResults.Samples(I).Mix1.Green.Ct = CType(sample.Points("Mix1").Channels("Green").Values("Ct"), Double)
                     End If
-                    If val.Points("Mix1").Channels("Green").Values.ContainsKey("FluorescenceValues") Then
-                        SrcRunResults.Samples(I).Mix1.Green.FluorescenceValues = CType(val.Points("Mix1").Channels("Green").Values("FluorescenceValues"), Double())
+                    If sample.Points("Mix1").Channels("Green").Values.ContainsKey("FluorescenceValues") Then
+                        SrcRunResults.Samples(I).Mix1.Green.FluorescenceValues = CType(sample.Points("Mix1").Channels("Green").Values("FluorescenceValues"), Double())
                     End If
                 End If
                 ' Yellow is read whether or not Green was present, but a sample result still needs
                 ' a nonzero Ct in both channels.
-                If val.Points("Mix1").Channels.ContainsKey("Yellow") Then
-                    If val.Points("Mix1").Channels("Yellow").Values.ContainsKey("Ct") Then
-                        SrcRunResults.Samples(I).Mix1.Yellow.Ct = CType(val.Points("Mix1").Channels("Yellow").Values("Ct"), Double)
+                If sample.Points("Mix1").Channels.ContainsKey("Yellow") Then
+                    If sample.Points("Mix1").Channels("Yellow").Values.ContainsKey("Ct") Then
+                        SrcRunResults.Samples(I).Mix1.Yellow.Ct = CType(sample.Points("Mix1").Channels("Yellow").Values("Ct"), Double)
                     End If
-                    If val.Points("Mix1").Channels("Yellow").Values.ContainsKey("FluorescenceValues") Then
-                        SrcRunResults.Samples(I).Mix1.Yellow.FluorescenceValues = CType(val.Points("Mix1").Channels("Yellow").Values("FluorescenceValues"), Double())
+                    If sample.Points("Mix1").Channels("Yellow").Values.ContainsKey("FluorescenceValues") Then
+                        SrcRunResults.Samples(I).Mix1.Yellow.FluorescenceValues = CType(sample.Points("Mix1").Channels("Yellow").Values("FluorescenceValues"), Double())
                     End If
                 End If
             End If
@@ -546,23 +546,23 @@ Public Class Calculator
         ReDim ProcessedRunResults.Samples(context.ProcessedMeasuredValues.Samples.Count)
         I = 0
 
-        For Each val In context.ProcessedMeasuredValues.Samples
+        For Each sample In context.ProcessedMeasuredValues.Samples
             ProcessedRunResults.Samples(I) = New MeasureData
-            If val.Points.ContainsKey("Mix1") Then
-                If val.Points("Mix1").Channels.ContainsKey("Green") Then
-                    If val.Points("Mix1").Channels("Green").Values.ContainsKey("Ct") Then
-                        ProcessedRunResults.Samples(I).Mix1.Green.Ct = CType(val.Points("Mix1").Channels("Green").Values("Ct"), Double)
+            If sample.Points.ContainsKey("Mix1") Then
+                If sample.Points("Mix1").Channels.ContainsKey("Green") Then
+                    If sample.Points("Mix1").Channels("Green").Values.ContainsKey("Ct") Then
+                        ProcessedRunResults.Samples(I).Mix1.Green.Ct = CType(sample.Points("Mix1").Channels("Green").Values("Ct"), Double)
                     End If
-                    If val.Points("Mix1").Channels("Green").Values.ContainsKey("FluorescenceValues") Then
-                        ProcessedRunResults.Samples(I).Mix1.Green.FluorescenceValues = CType(val.Points("Mix1").Channels("Green").Values("FluorescenceValues"), Double())
+                    If sample.Points("Mix1").Channels("Green").Values.ContainsKey("FluorescenceValues") Then
+                        ProcessedRunResults.Samples(I).Mix1.Green.FluorescenceValues = CType(sample.Points("Mix1").Channels("Green").Values("FluorescenceValues"), Double())
                     End If
                 End If
-                If val.Points("Mix1").Channels.ContainsKey("Yellow") Then
-                    If val.Points("Mix1").Channels("Yellow").Values.ContainsKey("Ct") Then
-                        ProcessedRunResults.Samples(I).Mix1.Yellow.Ct = CType(val.Points("Mix1").Channels("Yellow").Values("Ct"), Double)
+                If sample.Points("Mix1").Channels.ContainsKey("Yellow") Then
+                    If sample.Points("Mix1").Channels("Yellow").Values.ContainsKey("Ct") Then
+                        ProcessedRunResults.Samples(I).Mix1.Yellow.Ct = CType(sample.Points("Mix1").Channels("Yellow").Values("Ct"), Double)
                     End If
-                    If val.Points("Mix1").Channels("Yellow").Values.ContainsKey("FluorescenceValues") Then
-                        ProcessedRunResults.Samples(I).Mix1.Yellow.FluorescenceValues = CType(val.Points("Mix1").Channels("Yellow").Values("FluorescenceValues"), Double())
+                    If sample.Points("Mix1").Channels("Yellow").Values.ContainsKey("FluorescenceValues") Then
+                        ProcessedRunResults.Samples(I).Mix1.Yellow.FluorescenceValues = CType(sample.Points("Mix1").Channels("Yellow").Values("FluorescenceValues"), Double())
                     End If
                 End If
             End If
@@ -813,23 +813,23 @@ Public Class Calculator
         ReDim FilteredRunResults.Samples(context.FilteredMeasuredValues.Samples.Count)
         I = 0
 
-        For Each val In context.FilteredMeasuredValues.Samples
+        For Each sample In context.FilteredMeasuredValues.Samples
             FilteredRunResults.Samples(I) = New MeasureData
-            If val.Points.ContainsKey("Mix1") Then
-                If val.Points("Mix1").Channels.ContainsKey("Green") Then
-                    If val.Points("Mix1").Channels("Green").Values.ContainsKey("Ct") Then
-                        FilteredRunResults.Samples(I).Mix1.Green.Ct = CType(val.Points("Mix1").Channels("Green").Values("Ct"), Double)
+            If sample.Points.ContainsKey("Mix1") Then
+                If sample.Points("Mix1").Channels.ContainsKey("Green") Then
+                    If sample.Points("Mix1").Channels("Green").Values.ContainsKey("Ct") Then
+                        FilteredRunResults.Samples(I).Mix1.Green.Ct = CType(sample.Points("Mix1").Channels("Green").Values("Ct"), Double)
                     End If
-                    If val.Points("Mix1").Channels("Green").Values.ContainsKey("FluorescenceValues") Then
-                        FilteredRunResults.Samples(I).Mix1.Green.FluorescenceValues = CType(val.Points("Mix1").Channels("Green").Values("FluorescenceValues"), Double())
+                    If sample.Points("Mix1").Channels("Green").Values.ContainsKey("FluorescenceValues") Then
+                        FilteredRunResults.Samples(I).Mix1.Green.FluorescenceValues = CType(sample.Points("Mix1").Channels("Green").Values("FluorescenceValues"), Double())
                     End If
                 End If
-                If val.Points("Mix1").Channels.ContainsKey("Yellow") Then
-                    If val.Points("Mix1").Channels("Yellow").Values.ContainsKey("Ct") Then
-                        FilteredRunResults.Samples(I).Mix1.Yellow.Ct = CType(val.Points("Mix1").Channels("Yellow").Values("Ct"), Double)
+                If sample.Points("Mix1").Channels.ContainsKey("Yellow") Then
+                    If sample.Points("Mix1").Channels("Yellow").Values.ContainsKey("Ct") Then
+                        FilteredRunResults.Samples(I).Mix1.Yellow.Ct = CType(sample.Points("Mix1").Channels("Yellow").Values("Ct"), Double)
                     End If
-                    If val.Points("Mix1").Channels("Yellow").Values.ContainsKey("FluorescenceValues") Then
-                        FilteredRunResults.Samples(I).Mix1.Yellow.FluorescenceValues = CType(val.Points("Mix1").Channels("Yellow").Values("FluorescenceValues"), Double())
+                    If sample.Points("Mix1").Channels("Yellow").Values.ContainsKey("FluorescenceValues") Then
+                        FilteredRunResults.Samples(I).Mix1.Yellow.FluorescenceValues = CType(sample.Points("Mix1").Channels("Yellow").Values("FluorescenceValues"), Double())
                     End If
                 End If
             End If
