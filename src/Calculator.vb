@@ -843,110 +843,110 @@ Public Class Calculator
         'Copy source object to destination
         Dim ret = New ResultContext
         Dim sampleResult As EndResult
-        Dim tmpEndResult = New EndResult
+        Dim reagentResult = New EndResult
 
         ' Reagent results go out in this fixed order, one key per reagent name, each reporting
         ' FinalRes.Reagents.<name>.Res. An entry that was never assigned reports the EndResultData
         ' default of 0.
-        ret.ReagentResults.Add("pko1", tmpEndResult)
+        ret.ReagentResults.Add("pko1", reagentResult)
 
         ' This covers an EndResult whose TestResults already holds Res: the existing entry is
         ' overwritten rather than added a second time.
-        If tmpEndResult.TestResults.ContainsKey("Res") Then
-            tmpEndResult.TestResults("Res") = FinalRes.Reagents.pko1.Res
+        If reagentResult.TestResults.ContainsKey("Res") Then
+            reagentResult.TestResults("Res") = FinalRes.Reagents.pko1.Res
         Else
-            tmpEndResult.TestResults.Add("Res", FinalRes.Reagents.pko1.Res)
+            reagentResult.TestResults.Add("Res", FinalRes.Reagents.pko1.Res)
         End If
 
         ' A fresh EndResult per reagent, so no two reagent keys share one TestResults collection.
-        tmpEndResult = New EndResult
+        reagentResult = New EndResult
 
-        ret.ReagentResults.Add("pko2", tmpEndResult)
+        ret.ReagentResults.Add("pko2", reagentResult)
 
-        If tmpEndResult.TestResults.ContainsKey("Res") Then
-            tmpEndResult.TestResults("Res") = FinalRes.Reagents.pko2.Res
+        If reagentResult.TestResults.ContainsKey("Res") Then
+            reagentResult.TestResults("Res") = FinalRes.Reagents.pko2.Res
         Else
-            tmpEndResult.TestResults.Add("Res", FinalRes.Reagents.pko2.Res)
+            reagentResult.TestResults.Add("Res", FinalRes.Reagents.pko2.Res)
         End If
 
-        tmpEndResult = New EndResult
+        reagentResult = New EndResult
 
-        ret.ReagentResults.Add("oko", tmpEndResult)
+        ret.ReagentResults.Add("oko", reagentResult)
 
-        If tmpEndResult.TestResults.ContainsKey("Res") Then
-            tmpEndResult.TestResults("Res") = FinalRes.Reagents.oko.Res
+        If reagentResult.TestResults.ContainsKey("Res") Then
+            reagentResult.TestResults("Res") = FinalRes.Reagents.oko.Res
         Else
-            tmpEndResult.TestResults.Add("Res", FinalRes.Reagents.oko.Res)
+            reagentResult.TestResults.Add("Res", FinalRes.Reagents.oko.Res)
         End If
 
-        tmpEndResult = New EndResult
+        reagentResult = New EndResult
 
-        ret.ReagentResults.Add("k1", tmpEndResult)
+        ret.ReagentResults.Add("k1", reagentResult)
 
-        If tmpEndResult.TestResults.ContainsKey("Res") Then
-            tmpEndResult.TestResults("Res") = FinalRes.Reagents.k1.Res
+        If reagentResult.TestResults.ContainsKey("Res") Then
+            reagentResult.TestResults("Res") = FinalRes.Reagents.k1.Res
         Else
-            tmpEndResult.TestResults.Add("Res", FinalRes.Reagents.k1.Res)
+            reagentResult.TestResults.Add("Res", FinalRes.Reagents.k1.Res)
         End If
 
-        tmpEndResult = New EndResult
+        reagentResult = New EndResult
 
-        ret.ReagentResults.Add("k2", tmpEndResult)
+        ret.ReagentResults.Add("k2", reagentResult)
 
-        If tmpEndResult.TestResults.ContainsKey("Res") Then
-            tmpEndResult.TestResults("Res") = FinalRes.Reagents.k2.Res
+        If reagentResult.TestResults.ContainsKey("Res") Then
+            reagentResult.TestResults("Res") = FinalRes.Reagents.k2.Res
         Else
-            tmpEndResult.TestResults.Add("Res", FinalRes.Reagents.k2.Res)
+            reagentResult.TestResults.Add("Res", FinalRes.Reagents.k2.Res)
         End If
 
-        tmpEndResult = New EndResult
+        reagentResult = New EndResult
 
-        ret.ReagentResults.Add("k3", tmpEndResult)
+        ret.ReagentResults.Add("k3", reagentResult)
 
-        If tmpEndResult.TestResults.ContainsKey("Res") Then
-            tmpEndResult.TestResults("Res") = FinalRes.Reagents.k3.Res
+        If reagentResult.TestResults.ContainsKey("Res") Then
+            reagentResult.TestResults("Res") = FinalRes.Reagents.k3.Res
         Else
-            tmpEndResult.TestResults.Add("Res", FinalRes.Reagents.k3.Res)
+            reagentResult.TestResults.Add("Res", FinalRes.Reagents.k3.Res)
         End If
 
-        tmpEndResult = New EndResult
+        reagentResult = New EndResult
 
-        ret.ReagentResults.Add("b1", tmpEndResult)
+        ret.ReagentResults.Add("b1", reagentResult)
 
-        If tmpEndResult.TestResults.ContainsKey("Res") Then
-            tmpEndResult.TestResults("Res") = FinalRes.Reagents.b1.Res
+        If reagentResult.TestResults.ContainsKey("Res") Then
+            reagentResult.TestResults("Res") = FinalRes.Reagents.b1.Res
         Else
-            tmpEndResult.TestResults.Add("Res", FinalRes.Reagents.b1.Res)
+            reagentResult.TestResults.Add("Res", FinalRes.Reagents.b1.Res)
         End If
 
-        tmpEndResult = New EndResult
+        reagentResult = New EndResult
 
-        ret.ReagentResults.Add("b2", tmpEndResult)
+        ret.ReagentResults.Add("b2", reagentResult)
 
-        If tmpEndResult.TestResults.ContainsKey("Res") Then
-            tmpEndResult.TestResults("Res") = FinalRes.Reagents.b2.Res
+        If reagentResult.TestResults.ContainsKey("Res") Then
+            reagentResult.TestResults("Res") = FinalRes.Reagents.b2.Res
         Else
-            tmpEndResult.TestResults.Add("Res", FinalRes.Reagents.b2.Res)
+            reagentResult.TestResults.Add("Res", FinalRes.Reagents.b2.Res)
         End If
 
-        tmpEndResult = New EndResult
+        reagentResult = New EndResult
 
-        ret.ReagentResults.Add("b3", tmpEndResult)
+        ret.ReagentResults.Add("b3", reagentResult)
 
-        If tmpEndResult.TestResults.ContainsKey("Res") Then
-            tmpEndResult.TestResults("Res") = FinalRes.Reagents.b3.Res
+        If reagentResult.TestResults.ContainsKey("Res") Then
+            reagentResult.TestResults("Res") = FinalRes.Reagents.b3.Res
         Else
-            tmpEndResult.TestResults.Add("Res", FinalRes.Reagents.b3.Res)
+            reagentResult.TestResults.Add("Res", FinalRes.Reagents.b3.Res)
         End If
 
-        tmpEndResult = New EndResult
+        reagentResult = New EndResult
 
-        ret.ReagentResults.Add("k_minus", tmpEndResult)
+        ret.ReagentResults.Add("k_minus", reagentResult)
 
-        If tmpEndResult.TestResults.ContainsKey("Res") Then
-            tmpEndResult.TestResults("Res") = FinalRes.Reagents.k_minus.Res
+        If reagentResult.TestResults.ContainsKey("Res") Then
+            reagentResult.TestResults("Res") = FinalRes.Reagents.k_minus.Res
         Else
-            tmpEndResult.TestResults.Add("Res", FinalRes.Reagents.k_minus.Res)
+            reagentResult.TestResults.Add("Res", FinalRes.Reagents.k_minus.Res)
         End If
 
         ' Length - 2 skips the unfilled last slot of FinalRes.Samples, so exactly one EndResult is
